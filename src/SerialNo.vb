@@ -188,7 +188,7 @@ Public Class SerialNo
                     End If
                     ' The counter is zero-padded to at least five digits, so 41 becomes "00041"
                     ' and 123456 stays "123456". Integer.Parse throws on a non-integer value,
-                    ' which the Catch below reports.
+                    ' which the Catch below reports, clearing mCounterVal so that it is not advanced.
                     Counter = String.Format("{0:00000}", Integer.Parse(mCounterVal))
                     ' The prefix is the first two letters of the class, upper-cased: "Mechanical"
                     ' with counter 41 gives "ME-00041". A one-letter class gives a one-letter
@@ -202,6 +202,7 @@ Public Class SerialNo
         Catch ex As Runtime.InteropServices.COMException
             MsgBox("HRESULT = 0x" & ex.ErrorCode.ToString("X") & vbCrLf & ex.Message)
         Catch ex As Exception
+            mCounterVal = ""
             MsgBox(ex.Message)
         End Try
 
