@@ -13,13 +13,11 @@ Public Class SerialNoTests
         Vault.AddObject(EdmObjectType.EdmObject_Folder, FolderID, New HostObject("Text Card"))
     End Sub
 
-    Private Function Counters(ByVal ParamArray values() As String) As IEdmDictionary5
-        Dim dict As IEdmDictionary5 = Vault.GetDictionary("Counters", True)
+    Private Sub Counters(ByVal ParamArray values() As String)
         For Each pair As String In values
-            dict.StringSetAt(pair.Split("="c)(0), pair.Split("="c)(1))
+            Vault.GetDictionary("Counters", True).StringSetAt(pair.Split("="c)(0), pair.Split("="c)(1))
         Next
-        Return dict
-    End Function
+    End Sub
 
     Private Function Counter(ByVal key As String) As String
         Dim value As String = Nothing
