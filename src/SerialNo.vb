@@ -41,7 +41,6 @@ Public Class SerialNo
 
         Try
 
-            MsgBox("Attach to process, then click on OK.")
             Debug.Print(System.Enum.GetName(GetType(EdmLib.EdmCmdType), poCmd.meCmdType))
 
 
@@ -54,6 +53,13 @@ Public Class SerialNo
                         Case 1
                             mClass = "Mechanical"
                             GenerateSerialNo(poCmd, ppoData)
+                            ' The counter is advanced past the serials written, and both fields are
+                            ' cleared so that a later button press looks up its class again.
+                            If Not mCounterVal = "" Then
+                                mCounterVal = SetDictionaryValue(vault, "Counters", mClass, CStr(CDbl(mCounterVal) + 1))
+                            End If
+                            mClass = ""
+                            mCounterVal = ""
                     End Select
                 Case EdmLib.EdmCmdType.EdmCmd_CardButton
 
@@ -177,8 +183,7 @@ Public Class SerialNo
                 poCmdData = CType(ppoData, EdmLib.EdmCmdData())
                 For lLoop = LBound(poCmdData) To UBound(poCmdData)
 
-                    ' The counter is re-read for each entry, but nothing in the loop changes it,
-                    ' so every entry in one call gets the same serial number.
+                    ' The counter is re-read for each entry.
                     mCounterVal = GetDictionaryValue(CType(poCmd.mpoVault, EdmLib.IEdmVault5), "Counters", mClass)
 
                     ' An empty value means no dictionary, no key or a read error. The loop then
@@ -186,9 +191,13 @@ Public Class SerialNo
                     If mCounterVal = "" Then
                         Exit For
                     End If
+                    ' Each further entry takes the next number, so that no two entries get the same
+                    ' serial, and mCounterVal keeps the last number used for the caller to advance.
+                    ' Integer.Parse throws on a non-integer value, which the Catch below reports,
+                    ' clearing mCounterVal so that it is not advanced.
+                    mCounterVal = CStr(Integer.Parse(mCounterVal) + lLoop - LBound(poCmdData))
                     ' The counter is zero-padded to at least five digits, so 41 becomes "00041"
-                    ' and 123456 stays "123456". Integer.Parse throws on a non-integer value,
-                    ' which the Catch below reports, clearing mCounterVal so that it is not advanced.
+                    ' and 123456 stays "123456".
                     Counter = String.Format("{0:00000}", Integer.Parse(mCounterVal))
                     ' The prefix is the first two letters of the class, upper-cased: "Mechanical"
                     ' with counter 41 gives "ME-00041". A one-letter class gives a one-letter

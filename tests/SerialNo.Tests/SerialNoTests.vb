@@ -1,11 +1,12 @@
-' Each test drives SerialNo through IEdmAddIn5 on the host stand-in, as the host does. Every OnCmd
-' first shows a message box; a timer closes each box that opens.
+' Each test drives SerialNo through IEdmAddIn5 on the host stand-in, as the host does. The add-in
+' reports errors in message boxes; a timer closes and counts each box that opens.
 Public Class SerialNoTests
     Private Const FolderID As Integer = 3
     Private Const FileID As Integer = 4
     Private ReadOnly Vault As New HostVault
     Private ReadOnly CmdMgr As New HostCmdMgr
     Private ReadOnly AddIn As IEdmAddIn5 = New Global.SerialNo.SerialNo
+    Private Boxes As Integer
 
     Public Sub New()
         Dim info As New EdmAddInInfo
@@ -33,6 +34,7 @@ Public Class SerialNoTests
             AddHandler closer.Tick, Sub()
                                         For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
                                             box.Close()
+                                            Boxes += 1
                                         Next
                                     End Sub
             closer.Start()
@@ -67,10 +69,15 @@ Public Class SerialNoTests
     End Sub
 
     <Fact>
-    Public Sub MenuCommandGivesEachEntryTheMechanicalSerial()
-        Counters("Mechanical=41")
-        Assert.Equal({"ME-00041", "ME-00041"}, Send(EdmCmdType.EdmCmd_Menu, {New EdmCmdData, New EdmCmdData}))
-        Assert.Equal("41", Counter("Mechanical"))
+    Public Sub MenuCommandGivesEachEntryItsOwnMechanicalSerial()
+        Counters("Mechanical=41", "Electrical=7")
+        AddFile("EL-00007")
+        Assert.Equal({"ME-00041", "ME-00042"}, Send(EdmCmdType.EdmCmd_Menu, {New EdmCmdData, New EdmCmdData}))
+        Assert.Equal("43", Counter("Mechanical"))
+        Assert.Equal(0, Boxes)
+        ' A later button press looks its class up again.
+        Assert.Equal("EL-00007", PressButton())
+        Assert.Equal("8", Counter("Electrical"))
     End Sub
 
     <Fact>
