@@ -119,7 +119,7 @@ Public Class SerialNo
 
                 Case CType(37, EdmLib.EdmCmdType)
 
-                    Dim data As Boolean = True
+                    Dim Ok As Boolean = True
                     Dim CardTitle As String
                     Dim Comment As String
                     Dim ParentID As Integer
@@ -128,15 +128,15 @@ Public Class SerialNo
                     Dim CardVariable As EdmLib.IEdmEnumeratorVariable5
                     Dim Card As EdmLib.IEdmCard5
 
-                    Dim data2 As EdmLib.EdmCmdData
-                    data2 = CType(ppoData.GetValue(0), EdmLib.EdmCmdData)
+                    Dim data As EdmLib.EdmCmdData
+                    data = CType(ppoData.GetValue(0), EdmLib.EdmCmdData)
 
-                    CardID = data2.mlObjectID1
-                    ParentID = data2.mlObjectID2
-                    CardID = data2.mlObjectID3
-                    CardTitle = data2.mbsStrData1
-                    UserName = data2.mbsStrData2
-                    Dim extraData As EdmLib.IEdmStrLst5 = CType(data2.mpoExtra, EdmLib.IEdmStrLst5)
+                    CardID = data.mlObjectID1
+                    ParentID = data.mlObjectID2
+                    CardID = data.mlObjectID3
+                    CardTitle = data.mbsStrData1
+                    UserName = data.mbsStrData2
+                    Dim extraData As EdmLib.IEdmStrLst5 = CType(data.mpoExtra, EdmLib.IEdmStrLst5)
                     CardVariable = CType(poCmd.mpoExtra, EdmLib.IEdmEnumeratorVariable5)
                     Card = CType(poCmd.mpoExtra, EdmLib.IEdmCard5)
                     Comment = poCmd.mbsComment
@@ -144,7 +144,7 @@ Public Class SerialNo
                     ' A TextFileCard only records the class for a later save. A Text Card advances
                     ' the counter for the class held in mClass.
                     If Card.Name = "TextFileCard" And Comment = "OK" Then
-                        data = CardVariable.GetVar("Class", CardTitle, mClass)
+                        Ok = CardVariable.GetVar("Class", CardTitle, mClass)
                     ElseIf Card.Name = "Text Card" And Comment = "OK" Then
                         'Increment the counter
                         If Not mCounterVal = "" Then
@@ -277,12 +277,12 @@ Public Class SerialNo
             myDictionary = Vault.GetDictionary(DictionaryName, False)
 
             If Not myDictionary Is Nothing Then
-                Dim mPos As EdmLib.IEdmPos5
-                mPos = myDictionary.StringGetFirstPosition()
-                Do Until mPos.IsNull
+                Dim pos As EdmLib.IEdmPos5
+                pos = myDictionary.StringGetFirstPosition()
+                Do Until pos.IsNull
                     Dim KeyName As String = ""
                     Dim Value As String = ""
-                    myDictionary.StringGetNextAssoc(mPos, KeyName, Value)
+                    myDictionary.StringGetNextAssoc(pos, KeyName, Value)
                     ' The key's prefix is upper-cased but the serial's is not, so a lower-case
                     ' serial prefix never matches. The first matching key in dictionary order wins
                     ' when two classes share their first two letters.
