@@ -131,12 +131,10 @@ Public Class SerialNo
                     Dim data As EdmLib.EdmCmdData
                     data = CType(ppoData.GetValue(0), EdmLib.EdmCmdData)
 
-                    CardID = data.mlObjectID1
                     ParentID = data.mlObjectID2
                     CardID = data.mlObjectID3
                     CardTitle = data.mbsStrData1
                     UserName = data.mbsStrData2
-                    Dim extraData As EdmLib.IEdmStrLst5 = CType(data.mpoExtra, EdmLib.IEdmStrLst5)
                     CardVariable = CType(poCmd.mpoExtra, EdmLib.IEdmEnumeratorVariable5)
                     Card = CType(poCmd.mpoExtra, EdmLib.IEdmCard5)
                     Comment = poCmd.mbsComment

@@ -78,9 +78,6 @@ Public Interface IEdmEnumeratorVariable5
     Function GetVar(ByVal name As String, ByVal config As String, ByRef value As String) As Boolean
 End Interface
 
-Public Interface IEdmStrLst5
-End Interface
-
 Public Interface IEdmDictionary5
     Function StringGetAt(ByVal key As String, ByRef value As String) As Boolean
     Sub StringSetAt(ByVal key As String, ByVal value As String)
